@@ -25,6 +25,7 @@ Public Class SalesPositionTests
     <Fact>
     Public Sub OpenPage_ShowsTodayAndTheParameterDayCounts()
         Dim strHtml As String = New WebClient().DownloadString(PageUrl)
+        Assert.Matches("id=""txtCategory"" oninput=""[^""]*hidCategoryCode[^""]*= this.value;""", strHtml)
         Assert.Equal(DateTime.Now.ToString("dd/MM/yyyy"), FieldValue(strHtml, "txtDate"))
         Assert.Equal({"7", "15", "30"}, {FieldValue(strHtml, "txtMinimum"), FieldValue(strHtml, "txtMedium"), FieldValue(strHtml, "txtMaximum")})
     End Sub
@@ -53,7 +54,7 @@ Public Class SalesPositionTests
         Assert.Equal("", Rows(Show("ReorderLevel=radMinimum"))("ABCDEFGHIJKLMNOP")(5))
         Sql("INSERT INTO pharmacy_sale (it_code, sal_date, sal_qty) VALUES ('TST1', '2026-06-14', 4)")
         Assert.Equal("4", Rows(Show("ReorderLevel=radMinimum"))("ABCDEFGHIJKLMNOP")(5))
-        Assert.Equal("", Rows(Show())("ABCDEFGHIJKLMNOP")(5))
+        Assert.All(Rows(Show()).Values, Sub(arrRow) Assert.Equal("", arrRow(5)))
     End Sub
 
     <Fact>
