@@ -9,7 +9,6 @@
         .list { border-collapse: collapse; table-layout: fixed; width: 760px; }
         .list td, .list th { border: 1px solid #999; padding: 2px 4px; width: 80px; }
         .list td:first-child, .list th:first-child { width: 200px; }
-        @media print { .noprint { display: none; } }
     </style>
     <script type="text/javascript">
         function ShowError(title, message) { alert(title + ' : ' + message); }
@@ -69,10 +68,8 @@
                 </div>
             </ContentTemplate>
         </asp:UpdatePanel>
-        <div class="noprint">
-            <asp:Button ID="btnPrint" runat="server" Text="Print" OnClientClick="window.print(); return false;" />
-            <asp:Button ID="btnClose" runat="server" Text="Close" OnClientClick="window.close(); return false;" />
-        </div>
+        <asp:Button ID="btnPrint" runat="server" Text="Print" OnClientClick="window.print(); return false;" />
+        <asp:Button ID="btnClose" runat="server" Text="Close" OnClientClick="window.close(); return false;" />
     </form>
 </body>
 </html>
