@@ -26,11 +26,16 @@ psql_admin() { su postgres -c "psql -tAq -c \"$1\""; }
     psql_admin "CREATE ROLE pharmacystore LOGIN PASSWORD 'pharmacystore'"
 [ "$(psql_admin "SELECT 1 FROM pg_database WHERE datname = 'pharmacystore'")" = 1 ] ||
     psql_admin "CREATE DATABASE pharmacystore OWNER pharmacystore"
-PGPASSWORD=pharmacystore psql -h 127.0.0.1 -U pharmacystore -d pharmacystore -q -v ON_ERROR_STOP=1 -f "$root/db/schema.sql"
+PGPASSWORD=pharmacystore PGOPTIONS=--client-min-messages=warning psql -h 127.0.0.1 -U pharmacystore -d pharmacystore -q -v ON_ERROR_STOP=1 -f "$root/db/schema.sql"
 
-for pidfile in "$run"/*.pid; do
-    [ -f "$pidfile" ] && { kill "$(cat "$pidfile")" 2>/dev/null || true; rm -f "$pidfile"; }
-done
+stop_started() {
+    for pidfile in "$run"/*.pid; do
+        [ -f "$pidfile" ] || continue
+        kill "$(cat "$pidfile")" 2>/dev/null || true
+        rm -f "$pidfile"
+    done
+}
+stop_started
 sleep 1
 # Mono compiles the VB page with the vbnc found first on PATH: host/vbnc runs Roslyn's vbc.
 PATH="$root/host:$PATH" nohup fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:9000 \
@@ -68,10 +73,7 @@ if [ "${1:-}" = test ]; then
     code=0
     mono "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe" \
         "$root/tests/bin/Tests.dll" || code=$?
-    for pidfile in "$run"/*.pid; do
-        kill "$(cat "$pidfile")" 2>/dev/null || true
-        rm -f "$pidfile"
-    done
+    stop_started
     [ $pg_was_up = yes ] || service postgresql stop
     exit $code
 fi
