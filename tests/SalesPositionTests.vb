@@ -8,6 +8,7 @@ Public Class SalesPositionTests
     Const PageUrl As String = "http://127.0.0.1:8080/salesposition.aspx"
     Shared ReadOnly SiteDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "src")
     Shared ReadOnly LogFile As String = Path.Combine(SiteDir, "App_Data", "ErrorLog.txt")
+    Shared ReadOnly ConnectionString As String = XDocument.Load(Path.Combine(SiteDir, "Web.config")).Descendants("add").First(Function(x) x.@name = "PharmacyStore").@connectionString
 
     Public Sub New()
         Dispose()
@@ -138,8 +139,7 @@ Public Class SalesPositionTests
     End Function
 
     Private Shared Sub Sql(ByVal strSql As String)
-        Dim strConnection As String = XDocument.Load(Path.Combine(SiteDir, "Web.config")).Descendants("add").First(Function(x) x.@name = "PharmacyStore").@connectionString
-        Using cn As New NpgsqlConnection(strConnection)
+        Using cn As New NpgsqlConnection(ConnectionString)
             cn.Open()
             Using cmd As New NpgsqlCommand(strSql, cn)
                 cmd.ExecuteNonQuery()
