@@ -34,19 +34,13 @@ Public Class SalesPositionTests
     <Fact>
     Public Sub PharmacySales_CountEachWindowAndReorderAtTheCheckedLevel()
         AddMovements("pharmacy_sale", "sal_date", "sal_qty")
-        Dim dicRows = Rows(Show("ReorderLevel=radMaximum"))
-        Assert.Equal(2, dicRows.Count)
-        Assert.Equal({"5", "3", "3", "15", "63", "58"}, dicRows("ABCDEFGHIJKLMNOP"))
-        Assert.Equal({"0", "0", "7", "7", "7", "7"}, dicRows("NO STOCK"))
+        AssertWindows(Rows(Show("ReorderLevel=radMaximum")), "58")
     End Sub
 
     <Fact>
     Public Sub PharmacyIssue_CountsEachWindowOfStoreIssues()
         AddMovements("store_issue", "sin_date", "sin_qty")
-        Dim dicRows = Rows(Show("cmbSalesPosition=2", "ReorderLevel=radMedium"))
-        Assert.Equal(2, dicRows.Count)
-        Assert.Equal({"5", "3", "3", "15", "63", "10"}, dicRows("ABCDEFGHIJKLMNOP"))
-        Assert.Equal({"0", "0", "7", "7", "7", "7"}, dicRows("NO STOCK"))
+        AssertWindows(Rows(Show("cmbSalesPosition=2", "ReorderLevel=radMedium")), "10")
     End Sub
 
     <Fact>
@@ -107,6 +101,16 @@ Public Class SalesPositionTests
             "('TST1', '2026-06-15', 1), ('TST1', '2026-06-08', 2), ('TST1', '2026-06-07', 4), ('TST1', '2026-05-31', 8), " +
             "('TST1', '2026-05-30', 16), ('TST1', '2026-05-16', 32), ('TST1', '2026-05-15', 64), ('TST1', '2026-06-16', 128), " +
             "('TST2', '2026-06-10', 7), ('TST3', '2026-06-10', 7)")
+    End Sub
+
+    ''' <summary>
+    ''' The rows AddMovements leads to: TST1 (name cut to 16) with stock 5 and 3 and the windows 3, 15
+    ''' and 63, TST2 with no stock row, and TST3 left out; strReOrder is TST1's for the checked level.
+    ''' </summary>
+    Private Shared Sub AssertWindows(ByVal dicRows As Dictionary(Of String, String()), ByVal strReOrder As String)
+        Assert.Equal(2, dicRows.Count)
+        Assert.Equal({"5", "3", "3", "15", "63", strReOrder}, dicRows("ABCDEFGHIJKLMNOP"))
+        Assert.Equal({"0", "0", "7", "7", "7", "7"}, dicRows("NO STOCK"))
     End Sub
 
     ''' <summary>
