@@ -283,12 +283,12 @@ Partial Class PharmacyStore_SalesPosition
                     dtStoreIssue = objBLL.GetStoreIssueSales(hidCategoryCode.Value)
                     dtPharmacy = objBLL.GetPharmacyStoreSales(hidCategoryCode.Value)
 
-                    Dim cn As New DataView
+                    Dim dndtCon As New DataView
                     ' Same row-building rules as the store-issue branch, applied to the
                     ' pharmacy-sales window data.
                     If Not IsNothing(dtMinimumData) Then
-                        cn = dtMinimumData.DefaultView
-                        dtDistinctItms = cn.ToTable(True, "IT_CODE")
+                        dndtCon = dtMinimumData.DefaultView
+                        dtDistinctItms = dndtCon.ToTable(True, "IT_CODE")
 
                         dtTempRept = New DataTable
 
