@@ -111,12 +111,10 @@ Partial Class PharmacyStore_SalesPosition
                         ' catch block.
                         fromDateEndMin = dtTochk.AddDays(Val(txtMinimum.Value.Trim()) * -1)
                     Else
-                        Dim lisval As DateTime
                         ' Zero or a negative count goes through the same subtraction: zero starts
                         ' the window on the chosen date, and a negative count starts it after that
                         ' date.
-                        lisval = dtTochk.AddDays(Val(txtMinimum.Value.Trim()) * -1)
-                        fromDateEndMin = lisval.ToString()
+                        fromDateEndMin = dtTochk.AddDays(Val(txtMinimum.Value.Trim()) * -1)
                     End If
 
                     dtMinimumData = objBLL.GetSalesMedicineOnDates(fromDateEndMin, dtTochk, hidCategoryCode.Value)
