@@ -85,7 +85,6 @@ Partial Class PharmacyStore_SalesPosition
             Dim fromDateEnd As DateTime
             Dim fromDateEndMed As DateTime
             Dim fromDateEndMin As DateTime
-            Dim toDate As String
 
             _genFn.ConvertToDate(txtDate.Value, dtTochk, "dd/MM/yyyy")
             ' The repeater is cleared first, so a warning, an empty result or an exception leaves
@@ -271,12 +270,12 @@ Partial Class PharmacyStore_SalesPosition
                     'maximum
                     If Convert.ToInt32(txtMaximum.Value.Trim()) > 0 Then
 
-                        toDate = dtTochk.AddDays(Val(txtMaximum.Value.Trim()) * -1)
+                        fromDateEnd = dtTochk.AddDays(Val(txtMaximum.Value.Trim()) * -1)
 
                     Else
-                        toDate = dtTochk.AddDays(Val(txtMaximum.Value.Trim()) * -1)
+                        fromDateEnd = dtTochk.AddDays(Val(txtMaximum.Value.Trim()) * -1)
                     End If
-                    dtMaximumData = objBLL.GetSalesPharmacyMedicineOnDates(toDate, dtTochk, hidCategoryCode.Value)
+                    dtMaximumData = objBLL.GetSalesPharmacyMedicineOnDates(fromDateEnd, dtTochk, hidCategoryCode.Value)
                     '----------------end
                     dtStoreIssue = objBLL.GetStoreIssueSales(hidCategoryCode.Value)
                     dtPharmacy = objBLL.GetPharmacyStoreSales(hidCategoryCode.Value)
