@@ -1,5 +1,5 @@
 ''' <summary>
-''' The page's jobs over HTTP against the site that ./run.sh test starts, with rows in the
+''' What the page does, over HTTP against the site that ./run.sh test starts, with rows in the
 ''' categories TSTCAT and TSTCA2 that each test inserts and removes itself.
 ''' </summary>
 Public Class SalesPositionTests
